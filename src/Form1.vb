@@ -489,6 +489,7 @@ Public Class Form1
         Dim jsonFile As String = IO.Path.GetDirectoryName(Application.ExecutablePath) & "\config.json"
         Dim br As New StreamReader(jsonFile)
         Dim jsonString = br.ReadToEnd
+        br.Close()
 
         Dim parsed = JObject.Parse(jsonString)
 
@@ -993,7 +994,11 @@ Public Class Form1
         Dim directoryName As String
         directoryName = Directory.GetCurrentDirectory()
 
-        Process.Start(directoryName)
+        Try
+            Process.Start(directoryName)
+        Catch ex As System.ComponentModel.Win32Exception
+            Process.Start("xdg-open", directoryName) ' Mono's shell opens no folder: the desktop's opener does
+        End Try
         Me.Close()
 
     End Sub
