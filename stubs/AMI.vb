@@ -18,7 +18,6 @@ Public Class AMI
     Public Const RS_UNKNOWN_TKEY As String = "10003"
     Public Const RS_UNKNOWN_PID As String = "10004"
 
-    Private Shared session As String = ""
     Private Shared ReadOnly xKeys As New Dictionary(Of String, String)
     Private Shared ReadOnly tKeys As New HashSet(Of String)
     Private Shared ReadOnly random As New Random()
@@ -114,8 +113,8 @@ Public Class AMI
         End Sub
     End Class
 
+    ' The stand-in server keeps no sessions.
     Public Shared Function AMI_SESSION(sid As String, length As Integer) As Integer
-        session = Left(sid, length)
         Return 0
     End Function
 

@@ -26,7 +26,7 @@ Namespace ServiceStack
         End Sub
 
         ' The {variables} of the path when it fits this route, else Nothing.
-        Friend Function Match(verb As String, requestPath As String) As Dictionary(Of String, String)
+        Friend Function PathVariables(verb As String, requestPath As String) As Dictionary(Of String, String)
             If Verbs <> "" AndAlso Not Verbs.ToUpperInvariant.Split(","c).Select(Function(v) v.Trim).Contains(verb) Then Return Nothing
             Dim pattern = "^" & Regex.Replace(Regex.Escape(Path.TrimEnd("/"c)), "\\\{(\w+)}", "(?<$1>[^/]+)") & "/?$"
             Dim re As New Regex(pattern, RegexOptions.IgnoreCase)
@@ -109,7 +109,7 @@ Namespace ServiceStack
             Next
             For Each requestType In assemblies.SelectMany(Function(a) a.GetTypes)
                 For Each route In requestType.GetCustomAttributes(Of RouteAttribute)()
-                    Dim vars = route.Match(verb, request.Url.AbsolutePath)
+                    Dim vars = route.PathVariables(verb, request.Url.AbsolutePath)
                     If vars IsNot Nothing Then
                         Dim answer = Invoke(requestType, verb, Bind(requestType, request, vars))
                         Write(context.Response, If(answer Is Nothing, 204, 200), If(answer Is Nothing, "", JsonConvert.SerializeObject(answer)))

@@ -29,7 +29,15 @@ Namespace ThaiNationalIDCard
     Public Class ThaiIDCard
         ' The card's fields; Nothing when there is no reader or no card.
         Public Function readAll() As Personal
-            Dim card = InsertedCard()
+            Return Read(InsertedCard(), False)
+        End Function
+
+        ' readAll with the photo's bytes in PhotoRaw.
+        Public Function readAllPhoto() As Personal
+            Return Read(InsertedCard(), True)
+        End Function
+
+        Private Shared Function Read(card As Dictionary(Of String, String), withPhoto As Boolean) As Personal
             If card Is Nothing Then Return Nothing
             Dim th = Parts(Field(card, "TH_NAME"), 4)
             Dim en = Parts(Field(card, "EN_NAME"), 4)
@@ -43,16 +51,8 @@ Namespace ThaiNationalIDCard
                 .Address = String.Join(" ", addr.Where(Function(p) p <> "")),
                 .Birthday = BuddhistDate(Field(card, "BIRTH")),
                 .Issue = BuddhistDate(Field(card, "ISSUE")),
-                .Expire = BuddhistDate(Field(card, "EXPIRE"))}
-        End Function
-
-        ' readAll with the photo's bytes in PhotoRaw.
-        Public Function readAllPhoto() As Personal
-            Dim person = readAll()
-            If person IsNot Nothing Then
-                person.PhotoRaw = IO.File.ReadAllBytes(Path.Combine(CardsFolder(), Field(InsertedCard(), "PHOTO")))
-            End If
-            Return person
+                .Expire = BuddhistDate(Field(card, "EXPIRE")),
+                .PhotoRaw = If(withPhoto, IO.File.ReadAllBytes(Path.Combine(CardsFolder(), Field(card, "PHOTO"))), Nothing)}
         End Function
 
         ' A #-separated field cut into n parts (missing parts are empty).

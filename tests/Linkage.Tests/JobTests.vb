@@ -97,8 +97,9 @@ Public Class JobTests
         InsertCard("officer")
         Dim form = ShowForm1()
         Assert.NotNull(AnswerMessageBox(Sub() form.Button4.PerformClick()))
-        Using run = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run")
+        Using run = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
             Assert.Equal(Application.ExecutablePath, run.GetValue(Application.ProductName))
+            run.DeleteValue(Application.ProductName)
         End Using
     End Sub
 
