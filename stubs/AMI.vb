@@ -160,11 +160,8 @@ Public Class AMI
 
     ' Text padded with spaces (or cut) to a field of n bytes.
     Private Shared Function Fixed(text As String, n As Integer) As Byte()
-        Dim b = Encoding.Default.GetBytes(text)
+        Dim b = Encoding.Default.GetBytes(text.PadRight(n))
         Array.Resize(b, n)
-        For i = Encoding.Default.GetByteCount(text) To n - 1
-            b(i) = 32
-        Next
         Return b
     End Function
 
