@@ -17,6 +17,7 @@ Public Class AMI
     Public Const RS_UNKNOWN_XKEY As String = "10002"
     Public Const RS_UNKNOWN_TKEY As String = "10003"
     Public Const RS_UNKNOWN_PID As String = "10004"
+    Public Const RS_WRONG_ENVELOPE As String = "10005"
 
     Private Shared ReadOnly xKeys As New Dictionary(Of String, String)
     Private Shared ReadOnly tKeys As New HashSet(Of String)
@@ -61,6 +62,7 @@ Public Class AMI
                 Case RS_UNKNOWN_XKEY : Return "XKey not given to that person"
                 Case RS_UNKNOWN_TKEY : Return "Not signed in (unknown TKey)"
                 Case RS_UNKNOWN_PID : Return "Person not found"
+                Case RS_WRONG_ENVELOPE : Return "Envelope not the card's answer to the XKey after a verified PIN"
                 Case Else : Return "Unknown return status " & code.ToString
             End Select
         End Function
@@ -186,8 +188,12 @@ Public Class AMI
                     xKeys(pid) = NewKey()
                     Return action & RS_OK & xKeys(pid)
                 Case "9081" ' PID(13) CID(16) XKEY(32) LEN:ENVELOPE: a new TKey for the XKey given to that PID
-                    Dim xKey As String = Nothing
-                    If Not xKeys.TryGetValue(Mid(request, 5, 13), xKey) OrElse xKey <> Mid(request, 34, 32) Then Return action & RS_UNKNOWN_XKEY
+                    Dim xKey As String = Nothing, pid = Mid(request, 5, 13)
+                    If Not xKeys.TryGetValue(pid, xKey) OrElse xKey <> Mid(request, 34, 32) Then Return action & RS_UNKNOWN_XKEY
+                    ' The envelope that the PID's card makes after a verified PIN: GetMatchStatus(1, 0, the XKey in hex), then EnvelopeGMSx(1, ...).
+                    Dim cid = Field(FindPerson(pid), "CID")
+                    Dim envelope = CardAnswer("ENV1", CardAnswer("1:0", BitConverter.ToString(Encoding.Default.GetBytes(xKey)).Replace("-", ""), cid), cid)
+                    If Mid(request, 66) <> envelope.Length & ":" & envelope Then Return action & RS_WRONG_ENVELOPE
                     Dim tKey = NewKey()
                     tKeys.Add(tKey)
                     Return action & RS_OK & tKey

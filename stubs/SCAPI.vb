@@ -44,6 +44,12 @@ Friend Module StubReader
             Return BitConverter.ToString(sha.ComputeHash(Encoding.UTF8.GetBytes(text))).Replace("-", "")
         End Using
     End Function
+
+    ' What the card of that CID answers to an input: GetMatchStatus (kind "keyNo:keyType"), EnvelopeGMSx, GetRMAC.
+    ' The AMI stand-in server checks an envelope with it.
+    Public Function CardAnswer(kind As String, input As String, cid As String) As String
+        Return Sha256Hex(kind & ":" & input & ":" & cid)
+    End Function
 End Module
 
 Public Class SCAPI
@@ -207,7 +213,7 @@ Public Class SCAPI
         Dim c = Card(status)
         If c Is Nothing Then Return -1
         If verifiedCid = "" Then Return Fail(status, ST_PIN_NOT_VERIFIED)
-        Dim iv = Sha256Hex(keyNo & ":" & keyType & ":" & Left(hexKey, keyLength) & ":" & verifiedCid)
+        Dim iv = CardAnswer(keyNo & ":" & keyType, Left(hexKey, keyLength), verifiedCid)
         Fill(hexIv, iv)
         ivLength = Math.Min(iv.Length, hexIv.Length)
         dataLen = If(keyLength = 64 AndAlso System.Text.RegularExpressions.Regex.IsMatch(hexKey, "^[0-9A-Fa-f]{64}$"), 1, 0)
@@ -227,7 +233,7 @@ Public Class SCAPI
     Private Shared Function Derive(kind As String, input As String, ByRef hexOut As String, ByRef outLength As Integer, ByRef status As Integer) As Integer
         Dim c = Card(status)
         If c Is Nothing Then Return -1
-        Dim result = Sha256Hex(kind & ":" & input & ":" & Field(c, "CID"))
+        Dim result = CardAnswer(kind, input, Field(c, "CID"))
         Fill(hexOut, result)
         outLength = Math.Min(result.Length, hexOut.Length)
         status = ST_OK

@@ -19,6 +19,9 @@ Public Class RuleTests
         form.Button1.PerformClick()
         Assert.Contains("PIN Incorrect try = 2", form.TextBoxOutput.Text)
         Assert.Equal("", form.TextBox4.Text.Trim)
+        Assert.DoesNotContain("Authorize LOGIN Success", form.TextBoxOutput.Text)
+        Assert.Equal("", form.TextBoxTKey.Text.Trim)
+        Assert.Equal("", Form1.Tkey)
 
         InsertCard(Nothing)
         form = ShowForm1()
