@@ -26,6 +26,7 @@ Public Class Form1
     Private rc9081 As AMI.Recive9081
     Private SID As String = Application.ProductName & Process.GetCurrentProcess.Id.ToString
     Public Shared OfficerInfo As Personal
+    Private Shared AllowedOrigins As String()
     Private idcard As New ThaiIDCard()
     Private Function ReadIDCard()
         returnCode = 99 : status = -99
@@ -98,6 +99,7 @@ Public Class Form1
                     xKeyPin = rc9080.XKey32.Trim
                 End If
             End If
+            Marshal.FreeHGlobal(pPtr)
         Catch ex As Exception
             Button1.Enabled = True
         End Try
@@ -117,6 +119,7 @@ Public Class Form1
             If (returnCode = 0) Then
                 If (pnLen = 0) Then
                     TextBoxOutput.Text &= Environment.NewLine & "Cannot PIN Function"
+                    Button1.Enabled = True
                 Else
                     returnCode = 99 : status = -99
                     returnCode = SCAPI.VerifyPIN(1, 0, pnStatus, status)
@@ -162,6 +165,7 @@ Public Class Form1
                 End If
             Else
                 TextBoxOutput.Text &= Environment.NewLine & "[rc=" & returnCode.ToString & "] [st=" & status.ToString & "] " & scapi_stt.GetStatus(status)
+                Button1.Enabled = True
             End If
         Catch ex As Exception
             Button1.Enabled = True
@@ -194,6 +198,7 @@ Public Class Form1
                     TextBoxOutput.Text &= "Authorize LOGIN Success"
                 End If
             End If
+            Marshal.FreeHGlobal(pPtr)
         Catch ex As Exception
             Button1.Enabled = True
         End Try
@@ -239,7 +244,7 @@ Public Class Form1
                 TextBoxOutput.Text &= "[rc=" & returnCode.ToString & "] [st=" & status.ToString & "] " & ami_stt.GetStatus3Description(status)
             End If
         Catch ex As Exception
-
+            TextBoxOutput.Text &= Environment.NewLine & ex.Message
         End Try
     End Function
     <Route("/linkage/cardinfo/{photo}", "GET")>
@@ -321,11 +326,17 @@ Public Class Form1
                     .result = True
                 }
             Catch ex As Exception
-
+                Return New CardInfoResponse() With {.message = ex.Message, .result = False}
             End Try
         End Function
 
         Public Function [Post](ByVal Request As ServiceCode)
+            Dim shown = Application.OpenForms.OfType(Of Form1)().FirstOrDefault()
+            If shown IsNot Nothing AndAlso shown.InvokeRequired Then
+                SyncLock GetType(HelloService) ' the sign-in and the citizen's Id are Shared: one request at a time
+                    Return shown.Invoke(New Func(Of Object)(Function() Post(Request)))
+                End SyncLock
+            End If
             If Form1.Tkey = "" Then
                 Form1.Button1_Click(Nothing, Nothing)
             End If
@@ -443,7 +454,7 @@ Public Class Form1
             MyBase.New("HttpListener Self-Host", GetType(HelloService).Assembly)
         End Sub
         Public Overrides Sub Configure(ByVal container As Funq.Container)
-            Plugins.Add(New CorsFeature())
+            Plugins.Add(New CorsFeature(allowOriginWhitelist:=AllowedOrigins))
         End Sub
     End Class
 
@@ -467,12 +478,13 @@ Public Class Form1
             TextBoxOutput.Text &= Environment.NewLine & Environment.NewLine
             Dim b(nSize) As Byte
             Marshal.Copy(pPtr, b, 0, nSize)
+            Marshal.FreeHGlobal(pPtr)
             Dim rc As New AMI.Recive5000(b)
             TextBoxOutput.Text = "Action: " & rc.ReActioCode4
-            TextBoxOutput.Text &= Environment.NewLine & "Office: " & TextBoxOfficeCode5.Text.Trim
-            TextBoxOutput.Text &= Environment.NewLine & "Version: " & TextBoxVersionCode2.Text.Trim
-            TextBoxOutput.Text &= Environment.NewLine & "Service: " & TextBoxServiceCode3.Text.Trim
-            TextBoxOutput.Text &= Environment.NewLine & "PID: " & TextBoxPIDex.Text.Trim
+            TextBoxOutput.Text &= Environment.NewLine & "Office: " & OfficeCode
+            TextBoxOutput.Text &= Environment.NewLine & "Version: " & VersionCode
+            TextBoxOutput.Text &= Environment.NewLine & "Service: " & ServiceCode
+            TextBoxOutput.Text &= Environment.NewLine & "PID: " & pid13
             TextBoxOutput.Text &= Environment.NewLine & "ReturnCode: " + returnCode.ToString
             TextBoxOutput.Text &= Environment.NewLine & "Status: " + status.ToString + " " & ami_stt.GetStatus3Description(status)
             TextBoxOutput.Text &= Environment.NewLine & "ReturnStatus: " + rc.ReturnStatus5
@@ -482,7 +494,7 @@ Public Class Form1
             Return rc.DataJSON
         Catch ex As Exception
             MessageBox.Show(ex.Message)
-            Return "fuck"
+            Return ""
         End Try
     End Function
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -498,6 +510,7 @@ Public Class Form1
         Dim servicename = parsed("AMI_SERVICE")
         Dim LKOfficecode = parsed("OFFICE_CODE")
         TextBoxLKOfficeCode.Text = LKOfficecode
+        AllowedOrigins = If(parsed("ALLOWED_ORIGINS"), New JArray()).ToObject(Of String())()
         Environment.SetEnvironmentVariable("AMI_HOST", url)
         Environment.SetEnvironmentVariable("AMI_SERVICE", servicename)
         ToolStripStatusLabel1.Text = "IP=" & GetTHisIP() & "  AMI_HOST=" & System.Environment.GetEnvironmentVariable("AMI_HOST") & "  AMI_SERVICE=" & System.Environment.GetEnvironmentVariable("AMI_SERVICE")
@@ -647,6 +660,7 @@ Public Class Form1
                         TextBoxOutput.Text &= Environment.NewLine & "5090 Authorize Success By People CARD"
                     End If
                 End If
+                Marshal.FreeHGlobal(pPtr)
             End If
         End If
 
@@ -748,6 +762,7 @@ Public Class Form1
                             End If
 
                         End If
+                        Marshal.FreeHGlobal(pPtr)
 
                     End If
                 End If
@@ -756,7 +771,7 @@ Public Class Form1
             End If
 
         Catch ex As Exception
-
+            TextBoxOutput.Text &= Environment.NewLine & ex.Message
         End Try
 
     End Sub
@@ -867,6 +882,7 @@ Public Class Form1
                                                 TextBoxOutput.Text &= Environment.NewLine & "5090 Authorize Success By People PINCODE"
                                             End If
                                         End If
+                                        Marshal.FreeHGlobal(pPtr)
 
 
                                     End If
@@ -905,6 +921,7 @@ Public Class Form1
             TextBoxOutput.Text &= Environment.NewLine & Environment.NewLine
             Dim b(nSize) As Byte
             Marshal.Copy(pPtr, b, 0, nSize)
+            Marshal.FreeHGlobal(pPtr)
             Dim rc As New AMI.Recive5000(b)
             TextBoxOutput.Text = "Action: " & rc.ReActioCode4
             TextBoxOutput.Text &= Environment.NewLine & "Office: " & TextBoxOfficeCode5.Text.Trim

@@ -44,10 +44,19 @@ Namespace ServiceStack
     Public Class Service
     End Class
 
-    ' Adds the CORS headers to each answer and answers OPTIONS.
+    ' Adds the CORS headers to each answer and answers OPTIONS; a page may read the answer only when its Origin is in the whitelist.
     Public Class CorsFeature
-        Friend Sub Apply(response As HttpListenerResponse)
-            response.AddHeader("Access-Control-Allow-Origin", "*")
+        Private ReadOnly whitelist As ICollection(Of String)
+
+        Public Sub New(allowOriginWhitelist As ICollection(Of String))
+            whitelist = allowOriginWhitelist
+        End Sub
+
+        Friend Sub Apply(request As HttpListenerRequest, response As HttpListenerResponse)
+            If whitelist.Contains(request.Headers("Origin")) Then
+                response.AddHeader("Access-Control-Allow-Origin", request.Headers("Origin"))
+                response.AddHeader("Vary", "Origin")
+            End If
             response.AddHeader("Access-Control-Allow-Methods", "GET, POST, PUT, DELETE, OPTIONS")
             response.AddHeader("Access-Control-Allow-Headers", "Content-Type")
         End Sub
@@ -101,7 +110,7 @@ Namespace ServiceStack
             Dim request = context.Request
             Dim verb = request.HttpMethod.ToUpperInvariant
             For Each cors In Plugins.OfType(Of CorsFeature)
-                cors.Apply(context.Response)
+                cors.Apply(request, context.Response)
                 If verb = "OPTIONS" Then
                     Write(context.Response, 200, "")
                     Return

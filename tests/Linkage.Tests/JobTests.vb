@@ -1,4 +1,5 @@
 Imports System.Drawing
+Imports System.Net
 Imports System.Reflection
 Imports Microsoft.Win32
 
@@ -37,25 +38,35 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J3_CardInfoWithPhoto()
+    Public Sub J3_CardInfoWithPhotoReadableByTheAllowedPagesAlone()
         InsertCard("citizen")
         ShowForm1()
         Dim answer = Http("/linkage/cardinfo/y")
         Assert.True(answer("result").ToObject(Of Boolean))
         Assert.Equal(CitizenPid, answer("CardInfo")("Citizenid").ToString)
         Assert.Equal(Photo("citizen"), answer("CardInfo")("PhotoRaw").ToString)
+
+        Dim allowed = JObject.Parse(File.ReadAllText(Path.Combine(Folder, "config.json")))("ALLOWED_ORIGINS")(0).ToString
+        Using page As New WebClient
+            For Each origin In {"http://example.org", allowed}
+                page.Headers("Origin") = origin
+                page.DownloadString("http://localhost:8787/linkage/cardinfo/n")
+                Assert.Equal(If(origin = allowed, origin, Nothing), page.ResponseHeaders("Access-Control-Allow-Origin"))
+            Next
+        End Using
     End Sub
 
     <Fact>
     Public Sub J4_ServiceByIdSignsInFirstAndAsksTheBrokerPerItem()
         InsertCard("officer")
-        ShowForm1()
+        Dim form = ShowForm1()
         Form1.Tkey = ""
         Dim answer = Http("/linkage/service", "{""Id"":""" & CitizenPid & """,""Items"":[" &
             "{""OfficeCode"":""00023"",""VersionCode"":""01"",""ServiceCode"":""001""}," &
             "{""OfficeCode"":""00023"",""VersionCode"":""01"",""ServiceCode"":""038""}]}")
         Assert.True(answer("result").ToObject(Of Boolean))
         Assert.NotEqual("", Form1.Tkey)
+        Assert.Equal(Form1.Tkey, form.TextBoxTKey.Text.Trim)
         Assert.Equal(OfficerPid, answer("OfficerInfo")("Citizenid").ToString)
         Assert.Equal(CitizenPid, answer("CardInfo")("Citizenid").ToString)
         Assert.Equal(CitizenPid, answer("payload")("00023-001-01")("PID").ToString)

@@ -29,6 +29,7 @@ Public Class RuleTests
         Assert.Equal("", form.TextBoxPID.Text.Trim)
         Assert.Equal("", form.TextBoxKEY.Text.Trim)
         Assert.Equal("", form.TextBoxTKey.Text.Trim)
+        Assert.True(form.Button1.Enabled)
     End Sub
 
     <Fact>

@@ -17,8 +17,10 @@ Friend Module TestSupport
         If card IsNot Nothing Then File.Copy(Path.Combine(Folder, "cards", card & ".card"), slot)
     End Sub
 
+    ' A new start of the program's main form: Form1's default instance on this thread, as the program shows it.
     Public Function ShowForm1() As Form1
-        Dim form As New Form1()
+        Global.Linkage.My.MyProject.Forms.Form1 = Nothing
+        Dim form = Global.Linkage.My.MyProject.Forms.Form1
         form.Show()
         Application.DoEvents()
         Return form
@@ -55,12 +57,14 @@ Friend Module TestSupport
         Return Application.OpenForms.OfType(Of T).FirstOrDefault
     End Function
 
-    ' A call to the program's HTTP service on localhost:8787.
+    ' A call to the program's HTTP service on localhost:8787, with this thread's forms kept answering meanwhile.
     Public Function Http(path As String, Optional body As String = Nothing) As JObject
         Using client As New WebClient With {.Encoding = Text.Encoding.UTF8}
-            If body Is Nothing Then Return JObject.Parse(client.DownloadString("http://localhost:8787" & path))
-            client.Headers(HttpRequestHeader.ContentType) = "application/json"
-            Return JObject.Parse(client.UploadString("http://localhost:8787" & path, body))
+            If body IsNot Nothing Then client.Headers(HttpRequestHeader.ContentType) = "application/json"
+            Dim answer = Task.Run(Function() If(body Is Nothing, client.DownloadString("http://localhost:8787" & path),
+                                                client.UploadString("http://localhost:8787" & path, body)))
+            Assert.True(WaitFor(Function() answer.IsCompleted))
+            Return JObject.Parse(answer.Result)
         End Using
     End Function
 
