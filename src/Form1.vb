@@ -75,17 +75,17 @@ Public Class Form1
         Dim nSize As Integer, nOutSize As Integer
         returnCode = 99 : status = -99
         Try
-            Dim tmp5090 As String
+            Dim reqBuffer As String
             If TextBoxLKOfficeCode.Text.Trim.Length = 5 Then
-                tmp5090 = String.Format("{0}{1}{2}{3}", "9080", TextBoxPID.Text.Trim, TextBoxCID.Text.Trim, TextBoxLKOfficeCode.Text.Trim)
+                reqBuffer = String.Format("{0}{1}{2}{3}", "9080", TextBoxPID.Text.Trim, TextBoxCID.Text.Trim, TextBoxLKOfficeCode.Text.Trim)
             Else
-                tmp5090 = String.Format("{0}{1}{2}{3}", "9080", TextBoxPID.Text.Trim, TextBoxCID.Text.Trim, "     ")
+                reqBuffer = String.Format("{0}{1}{2}{3}", "9080", TextBoxPID.Text.Trim, TextBoxCID.Text.Trim, "     ")
             End If
 
             nSize = 0 : nOutSize = 64 * 64 * 16
             Dim pPtr As IntPtr = Marshal.AllocHGlobal(nOutSize)
             AMI.AMI_SESSION(SID, SID.Length)
-            returnCode = AMI.AMI_REQUEST("", tmp5090, tmp5090.Length, pPtr, nOutSize, nSize, timeOut, status)
+            returnCode = AMI.AMI_REQUEST("", reqBuffer, reqBuffer.Length, pPtr, nOutSize, nSize, timeOut, status)
             If (returnCode <> 0) Then
                 TextBoxOutput.Text &= Environment.NewLine & "[rc=" & returnCode.ToString & "] [st=" & status.ToString & "] " & " " & ami_stt.GetStatus3Description(status)
             Else
