@@ -895,8 +895,8 @@ Public Class Form1
                 TextBoxOutput.Text &= Environment.NewLine & "rc=" & returnCode.ToString & " st=" & status.ToString
             End If
         Catch ex As Exception
-            Dim ZB5090 = CType(sender, Button)
-            MessageBox.Show(ex.Message, ZB5090.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+            Dim clickedButton = CType(sender, Button)
+            MessageBox.Show(ex.Message, clickedButton.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
         End Try
     End Sub
 
@@ -935,18 +935,18 @@ Public Class Form1
             TextBoxOutput.Text &= Environment.NewLine & " "
             showImage(rc.DataJSON)
         Catch ex As Exception
-            Dim ZB5000 = CType(sender, Button)
-            MessageBox.Show(ex.Message, ZB5000.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+            Dim clickedButton = CType(sender, Button)
+            MessageBox.Show(ex.Message, clickedButton.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
         End Try
     End Sub
     Private Sub showImage(ByVal jsonInput As String)
-        Dim ff = New FormIMG()
-        Dim f2037 = JsonConvert.DeserializeObject(Of LK_00023_01_038)(jsonInput)
-        Dim b As Byte() = Convert.FromBase64String(f2037.image)
+        Dim photoForm = New FormIMG()
+        Dim photo = JsonConvert.DeserializeObject(Of LK_00023_01_038)(jsonInput)
+        Dim b As Byte() = Convert.FromBase64String(photo.image)
         Dim ms = New IO.MemoryStream(b)
-        ff.PictureBox1.Image = Image.FromStream(ms)
-        ff.Show()
-        ff.Focus()
+        photoForm.PictureBox1.Image = Image.FromStream(ms)
+        photoForm.Show()
+        photoForm.Focus()
     End Sub
     Private Sub ToolStripStatusLabel1_Click(sender As Object, e As EventArgs)
 
