@@ -151,7 +151,7 @@ Public Class Form1
                                 Dim nOutDatLen1 As Integer = 255
                                 strHexOutDat = Space(255)
                                 returnCode = 99 : status = -99
-                                returnCode = SCAPI.EnvelopeGMSx((1), strHexIv, nIvLenth, strHexOutDat, nOutDatLen1, status)
+                                returnCode = SCAPI.EnvelopeGMSx(1, strHexIv, nIvLenth, strHexOutDat, nOutDatLen1, status)
                                 If (returnCode <> 0) Then
                                     TextBoxOutput.Text &= Environment.NewLine & "Envelop not work"
                                 Else
@@ -190,7 +190,7 @@ Public Class Form1
                 Marshal.Copy(pPtr, b, 0, nSize)
                 rc9081 = New AMI.Recive9081(b)
                 TextBoxTKey.Text = rc9081.TKey32
-                Tkey = (TextBoxTKey.Text.Trim)
+                Tkey = TextBoxTKey.Text.Trim
                 If rc9081.ReturnStatus5 <> "00000" Then
                     TextBoxOutput.Text &= Environment.NewLine & "[rs=" & rc9081.ReturnStatus5 & "]"
                     Tkey = ""
@@ -474,7 +474,6 @@ Public Class Form1
             Dim pPtr As IntPtr = Marshal.AllocHGlobal(nOutSize)
             AMI.AMI_SESSION(SID, SID.Length)
             returnCode = AMI.AMI_REQUEST("", reqBuffer, reqBuffer.Length, pPtr, nOutSize, nSize, timeOut, status)
-            Dim strtmp = TextBoxOutput.Text
             TextBoxOutput.Text &= Environment.NewLine & Environment.NewLine
             Dim b(nSize) As Byte
             Marshal.Copy(pPtr, b, 0, nSize)
@@ -617,7 +616,7 @@ Public Class Form1
         returnCode = 99 : status = -99
         returnCode = SCAPI.GetInfoADM(pcAdmInfo, nStatus, pnLen, pCmpCode, status)
         If (pnLen <> 0) Then
-            Dim HexRMACParam = BitConverter.ToString(Encoding.Default.GetBytes(xKeyPin)).ToString.Replace("-", "")
+            Dim HexRMACParam = BitConverter.ToString(Encoding.Default.GetBytes(xKeyPin)).Replace("-", "")
             Dim cRMac_out As String
             Dim nIn_Len As Integer = HexRMACParam.Length
             Dim nOut_Len As Integer
@@ -626,14 +625,14 @@ Public Class Form1
             returnCode = 99 : status = -99
             returnCode = SCAPI.GetRMAC(HexRMACParam, nIn_Len, cRMac_out, nOut_Len, status)
             If (returnCode <> 0) Then
-                TextBoxOutput.Text &= (Environment.NewLine & "RMAC rc=" & returnCode.ToString & " st=" & status.ToString) & ""
+                TextBoxOutput.Text &= Environment.NewLine & "RMAC rc=" & returnCode.ToString & " st=" & status.ToString
             Else
                 TextBoxOutput.Text &= Environment.NewLine & "RMAC=" & nOut_Len.ToString & ":[" & cRMac_out.Trim & "]"
                 Dim strHexOutDat As String
                 Dim strHexOutDatLen As Integer = 255
                 strHexOutDat = Space(255)
                 returnCode = 99 : status = -99
-                returnCode = SCAPI.EnvelopeGMSx((0), cRMac_out, nOut_Len, strHexOutDat, strHexOutDatLen, status)
+                returnCode = SCAPI.EnvelopeGMSx(0, cRMac_out, nOut_Len, strHexOutDat, strHexOutDatLen, status)
                 returnCode = 99 : status = -99
                 Dim nSize As Integer, nOutSize As Integer
                 Dim timeOut As Integer = 1000
@@ -714,7 +713,7 @@ Public Class Form1
                     Dim pnLen As Integer = 0
                     returnCode = 99 : status = -99
                     returnCode = SCAPI.GetInfoADM(pcAdmInfo, nStatus, pnLen, pCmpCode, status)
-                    Dim HexRMACParam = BitConverter.ToString(Encoding.Default.GetBytes(xKeyPin)).ToString.Replace("-", "")
+                    Dim HexRMACParam = BitConverter.ToString(Encoding.Default.GetBytes(xKeyPin)).Replace("-", "")
                     Dim cRMac_out As String
                     Dim nIn_Len As Integer = HexRMACParam.Length
                     Dim nOut_Len As Integer
@@ -723,14 +722,14 @@ Public Class Form1
                     returnCode = 99 : status = -99
                     returnCode = SCAPI.GetRMAC(HexRMACParam, nIn_Len, cRMac_out, nOut_Len, status)
                     If (returnCode <> 0) Then
-                        TextBoxOutput.Text &= (Environment.NewLine & "RMAC rc=" & returnCode.ToString & " st=" & status.ToString) & ""
+                        TextBoxOutput.Text &= Environment.NewLine & "RMAC rc=" & returnCode.ToString & " st=" & status.ToString
                     Else
                         TextBoxOutput.Text &= Environment.NewLine & "RMAC=" & nOut_Len.ToString & ":[" & cRMac_out.Trim & "]"
                         Dim strHexOutDat As String
                         Dim strHexOutDatLen As Integer = 255
                         strHexOutDat = Space(255)
                         returnCode = 99 : status = -99
-                        returnCode = SCAPI.EnvelopeGMSx((0), cRMac_out, nOut_Len, strHexOutDat, strHexOutDatLen, status)
+                        returnCode = SCAPI.EnvelopeGMSx(0, cRMac_out, nOut_Len, strHexOutDat, strHexOutDatLen, status)
                         returnCode = 99 : status = -99
                         Dim nSize As Integer, nOutSize As Integer
                         Dim timeOut As Integer = 1000
@@ -851,7 +850,7 @@ Public Class Form1
                                     Dim strHexOutDat As String
                                     Dim nOutDatLen1 As Integer = 255
                                     strHexOutDat = Space(255)
-                                    returnCode = SCAPI.EnvelopeGMSx((1), strHexIv, nIvLenth, strHexOutDat, nOutDatLen1, status)
+                                    returnCode = SCAPI.EnvelopeGMSx(1, strHexIv, nIvLenth, strHexOutDat, nOutDatLen1, status)
                                     If (returnCode <> 0) Then
                                         TextBoxOutput.Text &= Environment.NewLine & "5090 Envelop not work"
                                     Else
@@ -917,7 +916,6 @@ Public Class Form1
             Dim pPtr As IntPtr = Marshal.AllocHGlobal(nOutSize)
             AMI.AMI_SESSION(SID, SID.Length)
             returnCode = AMI.AMI_REQUEST("", reqBuffer, reqBuffer.Length, pPtr, nOutSize, nSize, timeOut, status)
-            Dim strtmp = TextBoxOutput.Text
             TextBoxOutput.Text &= Environment.NewLine & Environment.NewLine
             Dim b(nSize) As Byte
             Marshal.Copy(pPtr, b, 0, nSize)
