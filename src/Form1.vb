@@ -149,7 +149,7 @@ Public Class Form1
                                 getMatch = strHexIv
                                 Dim strHexOutDat As String
                                 Dim nOutDatLen1 As Integer = 255
-                                strHexOutDat = Space(255)
+                                strHexOutDat = Space(nOutDatLen1)
                                 returnCode = 99 : status = -99
                                 returnCode = SCAPI.EnvelopeGMSx(1, strHexIv, nIvLenth, strHexOutDat, nOutDatLen1, status)
                                 If (returnCode <> 0) Then
@@ -630,7 +630,7 @@ Public Class Form1
                 TextBoxOutput.Text &= Environment.NewLine & "RMAC=" & nOut_Len.ToString & ":[" & cRMac_out.Trim & "]"
                 Dim strHexOutDat As String
                 Dim strHexOutDatLen As Integer = 255
-                strHexOutDat = Space(255)
+                strHexOutDat = Space(strHexOutDatLen)
                 returnCode = 99 : status = -99
                 returnCode = SCAPI.EnvelopeGMSx(0, cRMac_out, nOut_Len, strHexOutDat, strHexOutDatLen, status)
                 returnCode = 99 : status = -99
@@ -727,7 +727,7 @@ Public Class Form1
                         TextBoxOutput.Text &= Environment.NewLine & "RMAC=" & nOut_Len.ToString & ":[" & cRMac_out.Trim & "]"
                         Dim strHexOutDat As String
                         Dim strHexOutDatLen As Integer = 255
-                        strHexOutDat = Space(255)
+                        strHexOutDat = Space(strHexOutDatLen)
                         returnCode = 99 : status = -99
                         returnCode = SCAPI.EnvelopeGMSx(0, cRMac_out, nOut_Len, strHexOutDat, strHexOutDatLen, status)
                         returnCode = 99 : status = -99
@@ -849,7 +849,7 @@ Public Class Form1
                                     TextBox4.Text = strHexIv
                                     Dim strHexOutDat As String
                                     Dim nOutDatLen1 As Integer = 255
-                                    strHexOutDat = Space(255)
+                                    strHexOutDat = Space(nOutDatLen1)
                                     returnCode = SCAPI.EnvelopeGMSx(1, strHexIv, nIvLenth, strHexOutDat, nOutDatLen1, status)
                                     If (returnCode <> 0) Then
                                         TextBoxOutput.Text &= Environment.NewLine & "5090 Envelop not work"
