@@ -3,12 +3,12 @@ Imports System.Net
 Imports System.Reflection
 Imports Microsoft.Win32
 
-' One test a job (J1 to J9 of DESIGN.md), through Form1 as the program shows it.
+' One test a job, through Form1 as the program shows it.
 Public Class JobTests
     Inherits FormTests
 
     <Fact>
-    Public Sub J1_StartReadsConfigListsReaderAndListens()
+    Public Sub StartReadsConfigListsReaderAndListens()
         InsertCard("officer")
         Dim config = JObject.Parse(File.ReadAllText(Path.Combine(Folder, "config.json")))
         Dim form = ShowForm1()
@@ -22,7 +22,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J2_OfficerSignsInWithCardAndPin()
+    Public Sub OfficerSignsInWithCardAndPin()
         InsertCard("officer")
         Dim form = ShowForm1()
         form.Button1.PerformClick()
@@ -38,7 +38,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J3_CardInfoWithPhotoReadableByTheAllowedPagesAlone()
+    Public Sub CardInfoWithPhotoReadableByTheAllowedPagesAlone()
         InsertCard("citizen")
         ShowForm1()
         Dim answer = Http("/linkage/cardinfo/y")
@@ -57,7 +57,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J4_ServiceByIdSignsInFirstAndAsksTheBrokerPerItem()
+    Public Sub ServiceByIdSignsInFirstAndAsksTheBrokerPerItem()
         InsertCard("officer")
         Dim form = ShowForm1()
         Form1.Tkey = ""
@@ -74,7 +74,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J5_FacePhotoOfThePidTyped()
+    Public Sub FacePhotoOfThePidTyped()
         InsertCard("officer")
         Dim form = ShowForm1()
         form.Button1.PerformClick()
@@ -84,7 +84,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J6_ConfigBrokerSavesConfigForTheNextStart()
+    Public Sub ConfigBrokerSavesConfigForTheNextStart()
         InsertCard("officer")
         Dim configFile = Path.Combine(Folder, "config.json")
         Dim original = File.ReadAllText(configFile)
@@ -102,7 +102,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J7_AutoRunRegistersTheProgram()
+    Public Sub AutoRunRegistersTheProgram()
         Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal),
                                                ".mono/registry/CurrentUser/software/microsoft/windows/currentversion/run"))
         InsertCard("officer")
@@ -115,7 +115,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J8_UpdateDllOpensTheFolderAndCloses()
+    Public Sub UpdateDllOpensTheFolderAndCloses()
         InsertCard("officer")
         Dim form = ShowForm1()
         form.Button2.PerformClick()
@@ -123,7 +123,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J9_TrayHidesShowsAndExits()
+    Public Sub TrayHidesShowsAndExits()
         InsertCard("officer")
         Dim form = ShowForm1()
         ' Minimising: the window manager iconifies the window, and Windows moves it off screen, which raises Move (Mono moves nothing).
